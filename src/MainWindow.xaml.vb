@@ -614,10 +614,10 @@ Public Class MainWindow
 
     'Anpassung des Masswertes, bei Änderungen im Hub Textfeld (txtStroke)
     Private Sub txtStroke_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtStroke.TextChanged
-        ' AndAlso ensures the range comparisons only run on numeric text, where the string
+        ' AndAlso ensures both range comparisons only run on numeric text, where the string
         ' converts. Text that is non-numeric or outside MinStroke..MaxStroke stores -1 as the
         ' stroke.
-        If IsNumeric(txtStroke.Text) AndAlso txtStroke.Text <= curData.MaxStroke And txtStroke.Text >= curData.MinStroke Then
+        If IsNumeric(txtStroke.Text) AndAlso txtStroke.Text <= curData.MaxStroke AndAlso txtStroke.Text >= curData.MinStroke Then
             curData.Stroke = txtStroke.Text
         Else
             curData.Stroke = -1

@@ -110,3 +110,16 @@ Partial Friend NotInheritable Class MySettings
         End Set
     End Property
 End Class
+
+Namespace My
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.PrivaLor.MySettings
+            Get
+                Return Global.PrivaLor.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace
