@@ -548,7 +548,7 @@ Public Class MainWindow
             My.Settings.availableVersion = strContent
 
             ' The comparison works on the version strings as stored in the settings.
-            If My.Settings.availableVersion < My.Settings.usedVersion Then
+            If My.Settings.availableVersion <= My.Settings.usedVersion Then
                 My.Settings.stateCheck = "actual"
             Else
                 My.Settings.stateCheck = "old"
