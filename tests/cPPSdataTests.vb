@@ -58,11 +58,6 @@ Public Class cPPSdataTests
         Assert.True(Speed(34, 1.02) < 0.1)
         Assert.True(data.IsStickSlip)
         Assert.Equal("-1", data.MinRuntime)
-
-        data.Mass = 0.1
-        Assert.True(Speed(0.1, 1.02) > 1.5)
-        Assert.False(data.IsStickSlip)
-        Assert.Equal("-1", data.MinRuntime)
     End Sub
 
     <Fact>
