@@ -49,7 +49,7 @@ Public Class cPPSdata
     Public Sub New(ByVal XMLstr As String)
         Dim ds As New _dsVELLABEX_Data
 
-        Dim bytes As Byte() = System.Text.Encoding.ASCII.GetBytes(XMLstr)
+        Dim bytes As Byte() = System.Text.Encoding.UTF8.GetBytes(XMLstr)
         Dim MemStream As MemoryStream = New MemoryStream(bytes)
         ds.ReadXml(MemStream)
 

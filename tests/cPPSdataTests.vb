@@ -9,8 +9,12 @@ Public Class cPPSdataTests
     Private Const C1 As Double = 3.4133
     Private Const C2 As Double = 2
 
+    Private Shared Function LoadData(Optional ByVal firstDsbfName As String = "DSBF-A") As cPPSdata
+        Return New cPPSdata(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "vellabex-data.xml")).Replace("DSBF-A", firstDsbfName))
+    End Function
+
     Private Shared Function WindowDefaults() As cPPSdata
-        Dim data As New cPPSdata(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "vellabex-data.xml")))
+        Dim data As cPPSdata = LoadData()
         data.Type = data.ArrDSBF(0)
         data.Pressure = 6
         data.Diameter = 32
@@ -76,6 +80,9 @@ Public Class cPPSdataTests
         data.Diameter = 32
         Assert.Equal(500, data.MaxStroke)
         Assert.Equal("50...500", data.GetStrokeRange)
+
+        ' A name with an umlaut reads back as it is written.
+        Assert.Equal("DSBF-Ä", LoadData("DSBF-Ä").ArrDSBF(0))
     End Sub
 
     <Fact>
