@@ -295,8 +295,8 @@ Public Class cPPSdata
 
     ''' <summary>
     ''' With exactly one matching row, the coefficients come straight from it. A stroke inside the
-    ''' range but not tabulated gets a runtime interpolated from the neighbouring tabulated strokes.
-    ''' Anything else clears the runtime and the coefficients.
+    ''' range but not tabulated gets a runtime interpolated from the neighbouring tabulated strokes
+    ''' and no coefficients. Anything else clears the runtime and the coefficients.
     ''' </summary>
     Private Sub RefreshCurrentValues()
         dvFormulas.RowFilter = GetFilterText()
@@ -312,6 +312,10 @@ Public Class cPPSdata
         ElseIf Stroke >= m_MinStroke And Stroke <= m_MaxStroke And Not m_ArrStroke.Contains(Stroke) Then
             m_MaxMass = CalculateMaxMass()
             InterpolateRuntime()
+            C1 = Nothing
+            C2 = Nothing
+            C3 = Nothing
+            C4 = Nothing
         Else
             m_MinRuntime = -1
             C1 = Nothing

@@ -162,4 +162,18 @@ Public Class cPPSdataTests
         Assert.False(data.IsStickSlip)
     End Sub
 
+    <Fact>
+    Public Sub InterpolationKeepsNoCoefficientsOfAnEarlierRow()
+        Dim maxStroke As XElement = <tbl_VariantsMaxStroke><VariantID>1</VariantID><DIAMETER_>32</DIAMETER_><MAXSTROKE_>200</MAXSTROKE_></tbl_VariantsMaxStroke>
+        Dim data As cPPSdata = SmallData(maxStroke, Row(100, 90, 0.05), Row(100, 0, 1), Row(200, 0, 1))
+        Assert.Equal("-1", RuntimeAt(data, 100, 90))
+        Assert.True(data.IsStickSlip)
+
+        ' 150 mm lies between the tabulated strokes, first at 90° with no neighbour above, then at 0°.
+        data.Stroke = 150
+        data.Position = 0
+        Assert.Equal("150 ms", data.MinRuntime)
+        Assert.False(data.IsStickSlip)
+    End Sub
+
 End Class
