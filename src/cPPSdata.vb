@@ -511,7 +511,7 @@ Public Class cPPSdata
         Select Case dt.Columns(cName).DataType.Name
             Case "String"
                 Return (From row As DataRow In dt Select row.Field(Of String)(cName)).Distinct.ToArray
-            Case "Integer"
+            Case "Int32"
                 Dim values As IEnumerable(Of Integer) = (From row As DataRow In dt Select row.Field(Of Integer)(cName)).Distinct
                 Dim valuesList As New List(Of Integer)
                 valuesList.AddRange(values.ToArray)

@@ -103,12 +103,14 @@ Public Class cPPSdataTests
         dt.Columns.Add("Stroke", GetType(Int16))
         dt.Columns.Add("Name", GetType(String))
         dt.Columns.Add("Date", GetType(Date))
-        dt.Rows.Add(100, "b", Date.Today)
-        dt.Rows.Add(20, "a", Date.Today)
-        dt.Rows.Add(100, "b", Date.Today)
-        dt.Rows.Add(5, "c", Date.Today)
+        dt.Columns.Add("Diameter", GetType(Integer))
+        dt.Rows.Add(100, "b", Date.Today, 40)
+        dt.Rows.Add(20, "a", Date.Today, 32)
+        dt.Rows.Add(100, "b", Date.Today, 40)
+        dt.Rows.Add(5, "c", Date.Today, 125)
 
         Assert.Equal({"5", "20", "100"}, cPPSdata.GetUniqueEntries(dt, "Stroke"))
+        Assert.Equal({"32", "40", "125"}, cPPSdata.GetUniqueEntries(dt, "Diameter"))
         Assert.Equal({"b", "a", "c"}, cPPSdata.GetUniqueEntries(dt, "Name"))
         Assert.Equal({""}, cPPSdata.GetUniqueEntries(dt, "Date"))
     End Sub
