@@ -430,8 +430,9 @@ Public Class cPPSdata
     End Function
 
     Public Function GetDkiUrl(Optional ByVal strokeUI As String = "", Optional ByVal diameterUI As String = "") As String
-        ' Stored stroke and diameter take priority over the UI strings. A placeholder left
-        ' unreplaced, or any exception, gives the general catalogue page instead of a search link.
+        ' Stored stroke and diameter take priority over the UI strings; a diameter of 0 is none
+        ' stored. A placeholder left unreplaced, or any exception, gives the general catalogue page
+        ' instead of a search link.
         Try
             Dim querry As String = m_SearchQuerry
 
@@ -441,7 +442,7 @@ Public Class cPPSdata
                 querry = querry.Replace("[STROKE]", strokeUI)
             End If
 
-            If m_Diameter <> -1 Then
+            If m_Diameter <> 0 Then
                 querry = querry.Replace("[DIAMETER]", m_Diameter)
             ElseIf Not diameterUI = "" Then
                 querry = querry.Replace("[DIAMETER]", diameterUI)

@@ -95,6 +95,11 @@ Public Class cPPSdataTests
         data.Stroke = -1
         Assert.Equal("http://xdki.catalogue.example/xdki/DKI3PortSearch.asp?qry=DSBF-A+32-120", data.GetDkiUrl("120", "32"))
         Assert.Equal("http://www.catalogue.example/catalogue/", data.GetDkiUrl("", "32"))
+
+        ' Before a diameter is stored, the selected diameter fills the query.
+        data = LoadData()
+        data.Type = data.ArrDSBF(0)
+        Assert.Equal("http://xdki.catalogue.example/xdki/DKI3PortSearch.asp?qry=DSBF-A+32-120", data.GetDkiUrl("120", "32"))
     End Sub
 
     <Fact>
