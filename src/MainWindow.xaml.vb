@@ -547,8 +547,9 @@ Public Class MainWindow
 
             My.Settings.availableVersion = strContent
 
-            ' The comparison works on the version strings as stored in the settings.
-            If My.Settings.availableVersion <= My.Settings.usedVersion Then
+            ' The versions are compared part by part as numbers, so 1.10.0 is newer than 1.9.0. A
+            ' version that does not parse throws, and the Catch sets the state to "unknown".
+            If New Version(My.Settings.availableVersion) <= New Version(My.Settings.usedVersion) Then
                 My.Settings.stateCheck = "actual"
             Else
                 My.Settings.stateCheck = "old"
