@@ -31,7 +31,8 @@ Public Class SplitButton
             Return cbxItems.ItemsSource
         End Get
         Set(value As IEnumerable)
-            cbxItems.Items.Clear()
+            ' Items can only be cleared while no source is bound; a bound list is replaced whole.
+            If cbxItems.ItemsSource Is Nothing Then cbxItems.Items.Clear()
             cbxItems.ItemsSource = value
             ' Selecting the first item gives the toggle a caption; an empty source leaves both the
             ' selection and the caption empty.
