@@ -19,7 +19,7 @@ Public Class SplitButton
 
     Public Property ShowContent As String
         Get
-            Return btnToggle.Content.ToString
+            Return btnToggle.Content?.ToString
         End Get
         Set(value As String)
             btnToggle.Content = value
