@@ -72,8 +72,8 @@ Public Class SplitButton
 
     Private Sub cbxItems_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cbxItems.SelectionChanged
         btnToggle.Content = cbxItems.SelectedItem
-        btnToggle.IsChecked = True
-        RaiseEvent Click(Me, e)
+        ' Checking an unchecked toggle raises Click through Checked; a checked one raises it here.
+        If btnToggle.IsChecked Then RaiseEvent Click(Me, e) Else btnToggle.IsChecked = True
     End Sub
 
     Private Sub btnToggle_Checked(sender As Object, e As RoutedEventArgs) Handles btnToggle.Checked
@@ -81,9 +81,11 @@ Public Class SplitButton
     End Sub
 
     ''' <summary>
-    ''' A click that checks the toggle raises Click twice, once from Checked and once here.
+    ''' A click leaves the toggle checked. Click is raised once, by Checked: a click on an unchecked
+    ''' toggle has checked it already, and one on a checked toggle has unchecked it, so it is checked
+    ''' again here.
     ''' </summary>
     Private Sub btnToggle_Click(sender As Object, e As RoutedEventArgs) Handles btnToggle.Click
-        RaiseEvent Click(Me, e)
+        btnToggle.IsChecked = True
     End Sub
 End Class
