@@ -38,6 +38,7 @@ Public Class SplitButton
             ' selection and the caption empty.
             If cbxItems.Items.Count <> 0 Then cbxItems.SelectedIndex = 0
             btnToggle.Content = cbxItems.SelectedItem
+            btnOpenDropDown.Visibility = Windows.Visibility.Visible
         End Set
     End Property
 
@@ -61,7 +62,7 @@ Public Class SplitButton
         If cbxItems.Items.Count > 1 Then
             btnOpenDropDown.Opacity = 1.0
         Else
-            ' Nothing in this class makes the arrow visible again once it is collapsed.
+            ' The arrow stays collapsed until ItemsSource is set again.
             btnOpenDropDown.Visibility = Windows.Visibility.Collapsed
         End If
     End Sub
