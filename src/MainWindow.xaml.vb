@@ -539,6 +539,7 @@ Public Class MainWindow
 
             Dim getResponse As WebResponse = myRequest.GetResponse()
             Dim strContent As String = New StreamReader(getResponse.GetResponseStream()).ReadToEnd()
+            getResponse.Close()
             ' 11 is the length of "<versionId>", so this keeps everything after the opening tag.
             ' If the response has no closing "</versionId>", Remove(-1) throws and the Catch sets
             ' the state to "unknown".
