@@ -34,7 +34,9 @@ Public Class cUpdate
                 Try
                     ' The counter is reset only after a successful response, so CurStart counts
                     ' the starts since the last answered check.
-                    Registry.CurrentUser.OpenSubKey(regPath & "\" & ToolName, True).SetValue("CurStart", "0")
+                    Dim rk As RegistryKey = Registry.CurrentUser.OpenSubKey(regPath & "\" & ToolName, True)
+                    rk.SetValue("CurStart", "0")
+                    rk.Close()
                 Catch
                 End Try
                 Return responseFromServer
