@@ -54,9 +54,10 @@ Public Class MainWindow
                     If pretty Then content += vbCrLf & vbTab & vbTab
                     content += """" & col.ColumnName & """:"
                     If pretty Then content += " "
-                    ' Non-string values have commas replaced by dots, so a value printed as "1,5"
-                    ' under a German culture is written as 1.5.
-                    If col.DataType.Name = "String" Then content += """" & row(col).ToString & """" Else content += row(col).ToString.Replace(",", ".")
+                    ' Strings are escaped for JSON. Non-string values have commas replaced by dots, so
+                    ' a value printed as "1,5" under a German culture is written as 1.5; an empty one
+                    ' is written as null.
+                    If col.DataType.Name = "String" Then content += System.Web.HttpUtility.JavaScriptStringEncode(row(col).ToString, True) Else content += If(row.IsNull(col), "null", row(col).ToString.Replace(",", "."))
                     ' The separator is skipped after the last column and after the last row, so no
                     ' trailing commas are written.
                     If col IsNot tab.Columns(tab.Columns.Count - 1) Then content += ","
