@@ -121,8 +121,8 @@ Public Class cPPSdataTests
     End Sub
 
     ''' <summary>
-    ''' Data with one variant for each cylinder, which the constructor needs, and formula rows for
-    ''' cylinder 1 at 32 mm and 6 bar whose speed is C3, whatever the load.
+    ''' Data with one variant for each cylinder, which the constructor needs, and the given rows:
+    ''' maximum strokes, or formula rows for cylinder 1 at 32 mm and 6 bar whose speed is C3.
     ''' </summary>
     Private Shared Function SmallData(ParamArray rows As XElement()) As cPPSdata
         Dim xml As XElement = <_dsVELLABEX_Data>
