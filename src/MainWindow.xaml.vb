@@ -281,7 +281,7 @@ Public Class MainWindow
         If (lb Is lbEnglish And My.Settings.UILanguage = 0) Or (lb Is lbDeutsch And My.Settings.UILanguage = 1) Then
 
         Else
-            CType(sender, Label).Foreground = New SolidColorBrush(System.Windows.Media.ColorConverter.ConvertFromString("#999999"))
+            lb.Foreground = New SolidColorBrush(System.Windows.Media.ColorConverter.ConvertFromString("#999999"))
         End If
     End Sub
 
