@@ -329,7 +329,7 @@ Public Class cPPSdata
         Try
             Dim dr As tbl_VariantsMaxStrokeRow
             ' No row for this variant and diameter makes the (0) index throw, leaving -1.
-            dr = dtVariantsMaxStroke.Select("VariantID = " & CInt(m_VariantID) & " AND DIAMETER_ = " & m_Diameter)(0)
+            dr = dtVariantsMaxStroke.Select("VariantID = " & m_VariantID & " AND DIAMETER_ = " & m_Diameter)(0)
 
             m_MaxStroke = dr.MAXSTROKE_
 
