@@ -101,7 +101,6 @@ Public Class cUpdate
             End If
             rk.Close()
         Catch ex As Exception
-            regPath.Clone()
         End Try
     End Sub
 
