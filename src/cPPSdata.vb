@@ -217,7 +217,7 @@ Public Class cPPSdata
         End Get
     End Property
 
-    Public ReadOnly Property dtFilteredForlumas As DataTable
+    Public ReadOnly Property dtFilteredFormulas As DataTable
         Get
             Return dvFormulas.ToTable
         End Get
@@ -360,7 +360,7 @@ Public Class cPPSdata
         End Try
     End Sub
 #End Region
-#Region "Prviate functions"
+#Region "Private functions"
 
     Private Function GetFilterText() As String
         Dim Filter As String = ""
